@@ -37,7 +37,7 @@ Public Class Form1
     Private ddfname() As String
     Private echk As Boolean
     Private cd As String = CurDir()
-    Private dirname As String = cd & "\temp"
+    Private dirname As String = cd & Path.DirectorySeparatorChar & "temp"
     Private nfname As String
     Private d As Integer = 1
     Private di As Integer = 1
@@ -54,11 +54,12 @@ Public Class Form1
             Dim j As Integer
             Dim gg() As String, g As Integer
             Dim h() As String
-            ' Command() is split on spaces, so a piece without ":" is glued back onto the previous
-            ' one; "C:\My Pics\a.jpg" arrives as "C:\My" and "Pics\a.jpg" and is rejoined.
+            ' Command() is split on spaces, so a piece without the volume separator (":" on
+            ' Windows) is glued back onto the previous one; "C:\My Pics\a.jpg" arrives as "C:\My"
+            ' and "Pics\a.jpg" and is rejoined.
             For j = 0 To UBound(ddfname)
                 f(0) = ddfname(j)
-                gg = Filter(f, ":", True)
+                gg = Filter(f, Path.VolumeSeparatorChar, True)
                 If UBound(gg) < 0 Then
                     h(g - 1) = h(g - 1) & " " & f(0)
                 Else
@@ -85,7 +86,7 @@ Public Class Form1
     ''' directory, so each running copy gets its own folder.
     ''' </summary>
     Private Sub dname() '一時フォルダ作成
-        Dim lastdir As String = cd & "\temp"
+        Dim lastdir As String = cd & Path.DirectorySeparatorChar & "temp"
 
         If Dir(dirname, FileAttribute.Directory) = "" Then
             MkDir(dirname)
@@ -108,8 +109,10 @@ Public Class Form1
 
             If Directory.Exists(dir) Then '選択したファイルがフォルダの場合
                 f = (Directory.GetFiles(dir, "*", SearchOption.TopDirectoryOnly))
+                Dim dd() As String = ddfname
                 ddfname = f
                 yomikomi()
+                ddfname = dd
             Else
                 If File.Exists(dir) Then '選択したファイルが単一ファイルの場合
                     exchk(ddfname(j))
@@ -119,6 +122,7 @@ Public Class Form1
                         ' Each list entry is the path plus one trailing digit, the number of
                         ' quarter turns (0 to 3) to reapply on display; "C:\a.jpg0" is shown
                         ' unrotated.
+                        ReDim Preserve flist(fn)
                         flist(fn) = nfname & "0"
                         fn = fn + 1
                     End If
@@ -155,7 +159,7 @@ Public Class Form1
             nfname = s
         Else
             Dim n As String = Path.GetFileName(s)
-            Dim cn As String = dirname & "\" & n
+            Dim cn As String = dirname & Path.DirectorySeparatorChar & n
             nfname = Replace(cn, "[1]", "")
 
             If Dir(nfname, FileAttribute.Normal) = "" Then
@@ -177,7 +181,7 @@ Public Class Form1
         Dim dr As String = Path.GetDirectoryName(nfname)
         Dim fn As String = Path.GetFileNameWithoutExtension(nfname)
         Dim fe As String = Path.GetExtension(nfname)
-        Dim ccfname As String = dr & "\" & fn & "_" & d & fe
+        Dim ccfname As String = dr & Path.DirectorySeparatorChar & fn & "_" & d & fe
 
         If Dir(ccfname, FileAttribute.Normal) <> "" Then
             d = d + 1
@@ -398,7 +402,7 @@ Public Class Form1
     Private Sub owari()
         If PictureBox1.Image Is Nothing = False Then PictureBox1.Image.Dispose()
         ' Kill fails when no file matches, hence the Dir check; RmDir then needs the folder empty.
-        If Dir(dirname & "\*.*", FileAttribute.Normal) <> "" Then Kill(dirname & "\*.*")
+        If Dir(dirname & Path.DirectorySeparatorChar & "*.*", FileAttribute.Normal) <> "" Then Kill(dirname & Path.DirectorySeparatorChar & "*.*")
         RmDir(dirname)
         End
 
@@ -406,7 +410,7 @@ Public Class Form1
 
     Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         If PictureBox1.Image Is Nothing = False Then PictureBox1.Image.Dispose()
-        If Dir(dirname & "\*.*", FileAttribute.Normal) <> "" Then Kill(dirname & "\*.*")
+        If Dir(dirname & Path.DirectorySeparatorChar & "*.*", FileAttribute.Normal) <> "" Then Kill(dirname & Path.DirectorySeparatorChar & "*.*")
         RmDir(dirname)
 
     End Sub
