@@ -12,7 +12,10 @@ Public Class ProgramTests
 
     Private Sub Run(ParamArray args() As String)
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "gmv.exe")
-        gmv = Process.Start(New ProcessStartInfo("mono", exe & " " & String.Join(" ", args)) With {.WorkingDirectory = start, .UseShellExecute = False})
+        Dim info As New ProcessStartInfo("mono", exe & " " & String.Join(" ", args)) With {.WorkingDirectory = start, .UseShellExecute = False}
+        ' A home of its own, so that Mono's file dialog starts afresh, not in a folder a former run left.
+        info.EnvironmentVariables("HOME") = pics
+        gmv = Process.Start(info)
     End Sub
 
     Private Shared Function Xdotool(args As String) As String
