@@ -105,7 +105,7 @@ Public Class ProgramTests
         Pick(Picture(Path.Combine(cache, "x"), "cat[1].png", 20, 10), Picture(Path.Combine(cache, "y"), "cat[1].png", 10, 20))
 
         Window("^cat_1\.png$")
-        Assert.Equal({"cat.png", "cat_1.png"}, Array.ConvertAll(Directory.GetFiles(temp).OrderBy(Function(f) f).ToArray(), Function(f) Path.GetFileName(f)))
+        Assert.Equal({"cat.png", "cat_1.png"}, Directory.GetFiles(temp).Select(AddressOf Path.GetFileName).OrderBy(Function(f) f))
         Xdotool("key Escape")
         Assert.True(gmv.WaitForExit(10000))
         Assert.False(Directory.Exists(temp))
