@@ -55,12 +55,12 @@ Public Class Form1
             Dim gg() As String, g As Integer
             Dim h() As String
             ' Command() is split on spaces, so a piece without the volume separator (":" on
-            ' Windows) is glued back onto the previous one; "C:\My Pics\a.jpg" arrives as "C:\My"
-            ' and "Pics\a.jpg" and is rejoined.
+            ' Windows) is glued back onto the previous one, if any; "C:\My Pics\a.jpg" arrives as
+            ' "C:\My" and "Pics\a.jpg" and is rejoined.
             For j = 0 To UBound(ddfname)
                 f(0) = ddfname(j)
                 gg = Filter(f, Path.VolumeSeparatorChar, True)
-                If UBound(gg) < 0 Then
+                If UBound(gg) < 0 And g > 0 Then
                     h(g - 1) = h(g - 1) & " " & f(0)
                 Else
                     ReDim Preserve h(g)
@@ -130,7 +130,7 @@ Public Class Form1
             End If
         Next
 
-        hyouji(fn - 1)
+        If fn > 0 Then hyouji(fn - 1)
         tugin = fn - 1
 
     End Sub

@@ -40,7 +40,9 @@ Public Class FormTests
     Public Sub DropJoinsFolderFilesAndFilesToTheListAndShowsTheLast()
         Dim folder As String = Path.Combine(dir, "folder")
         Picture(folder, "b.gif", 50, 100)
-        Dim form As Form1 = Dropped(Picture(dir, "x.png", 20, 10), folder, Picture(dir, "a.png", 200, 100))
+        ' An empty folder first, while no picture is shown yet, gives nothing to show.
+        Dim empty As String = Directory.CreateDirectory(Path.Combine(dir, "empty")).FullName
+        Dim form As Form1 = Dropped(empty, Picture(dir, "x.png", 20, 10), folder, Picture(dir, "a.png", 200, 100))
 
         Assert.Equal("a.png", form.Text)
         Assert.Equal(form.Height * 2, form.Width)

@@ -68,14 +68,18 @@ Public Class ProgramTests
     <Fact>
     Public Sub CommandLineShowsTheLastPictureNamed()
         Dim a As String = Picture(pics, "a.png", 100, 100)
+        Picture(start, "r.png", 100, 100)
         Picture(Path.Combine(pics, "dir"), "b.png", 200, 100)
         File.WriteAllText(Path.Combine(pics, "dir", "c.txt"), "not a picture")
-        Run(a, Path.Combine(pics, "dir"))
+        ' A relative path comes first, with no previous piece to be glued onto.
+        Run("r.png", a, Path.Combine(pics, "dir"))
 
         Dim geometry As String = Xdotool("getwindowgeometry --shell " & Window("^b\.png$"))
         Dim height As Integer = CInt(Split(Split(geometry, "HEIGHT=")(1), vbLf)(0))
         Assert.Contains($"WIDTH={height * 2}{vbLf}", geometry)
         Assert.True(Directory.Exists(temp))
+        Xdotool("key x")
+        Window("^r\.png$")
         Xdotool("key x")
         Window("^a\.png$")
     End Sub
