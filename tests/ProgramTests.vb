@@ -27,8 +27,13 @@ Public Class ProgramTests
     End Function
 
     ' Waits for a visible window whose title matches, makes it the active one and gives its id.
+    ' xdotool ends on BadWindow when a window closes during its search, so it is asked again.
     Private Shared Function Window(title As String) As String
-        Dim id As String = Xdotool("search --sync --onlyvisible --name """ & title & """").Split(ControlChars.Lf)(0)
+        Dim id As String = ""
+        Dim t As Date = Date.Now.AddSeconds(20)
+        While id = "" And Date.Now < t
+            id = Xdotool("search --sync --onlyvisible --name """ & title & """").Split(ControlChars.Lf)(0)
+        End While
         Assert.True(id <> "", "no window " & title)
         Xdotool("windowactivate --sync " & id)
         Return id
