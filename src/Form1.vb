@@ -308,34 +308,25 @@ Public Class Form1
 
     Private Sub kaiten90()
         If PictureBox1.Image Is Nothing = False Then
-            Dim ww As Integer = Me.Width
-            Dim hh As Integer = Me.Height
-            Dim img As Image = PictureBox1.Image
-            img.RotateFlip(RotateFlipType.Rotate90FlipNone)
+            PictureBox1.Image.RotateFlip(RotateFlipType.Rotate90FlipNone)
             PictureBox1.Refresh()
             ' hiritu still holds the ratio from before the turn, so width = height / hiritu; a 4:3
             ' picture at height 300 gets width 225.
-            Me.Width = Me.Height * 1 / hiritu
+            Me.Width = Me.Height / hiritu
         End If
     End Sub
     Private Sub kaiten180()
         If PictureBox1.Image Is Nothing = False Then
-            Dim ww As Integer = Me.Width
-            Dim hh As Integer = Me.Height
-            Dim img As Image = PictureBox1.Image
-            img.RotateFlip(RotateFlipType.Rotate180FlipNone)
+            PictureBox1.Image.RotateFlip(RotateFlipType.Rotate180FlipNone)
             PictureBox1.Refresh()
-            Me.Width = Me.Height * 1 / hiritu
+            Me.Width = Me.Height / hiritu
         End If
     End Sub
     Private Sub kaiten270()
         If PictureBox1.Image Is Nothing = False Then
-            Dim ww As Integer = Me.Width
-            Dim hh As Integer = Me.Height
-            Dim img As Image = PictureBox1.Image
-            img.RotateFlip(RotateFlipType.Rotate270FlipNone)
+            PictureBox1.Image.RotateFlip(RotateFlipType.Rotate270FlipNone)
             PictureBox1.Refresh()
-            Me.Width = Me.Height * 1 / hiritu
+            Me.Width = Me.Height / hiritu
         End If
     End Sub
 
