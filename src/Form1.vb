@@ -108,7 +108,7 @@ Public Class Form1
             dir = ddfname(j)
 
             If Directory.Exists(dir) Then '選択したファイルがフォルダの場合
-                f = (Directory.GetFiles(dir, "*", SearchOption.TopDirectoryOnly))
+                f = Directory.GetFiles(dir, "*", SearchOption.TopDirectoryOnly)
                 Dim dd() As String = ddfname
                 ddfname = f
                 yomikomi()
@@ -215,7 +215,7 @@ Public Class Form1
         wh()
 
         fname = tfname
-        Me.Text = System.IO.Path.GetFileName(fname)
+        Me.Text = Path.GetFileName(fname)
 
     End Sub
 
@@ -384,8 +384,7 @@ Public Class Form1
     Private Sub PictureBox1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles PictureBox1.DoubleClick
         ' A double click only closes the viewer when press and release are within 10 pixels, so
         ' quick drags do not close it.
-        Dim ii As Integer = Math.Abs(x - x2)
-        If ii < 10 Then
+        If Math.Abs(x - x2) < 10 Then
             owari()
         End If
     End Sub
