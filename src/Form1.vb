@@ -103,7 +103,6 @@ Public Class Form1
         Dim dir As String
         Dim f() As String
 
-        ReDim Preserve flist(fn + UBound(ddfname))
         For j = 0 To UBound(ddfname)
             dir = ddfname(j)
 
